@@ -89,7 +89,7 @@ Public Class KeyDecoder
    Public Shared Function DecodeProductKey1(ByVal digitalProductId As Byte()) As [String]
       ' Only up to 24 characters are ever used - call it the key character map.
       Dim map As Char() = New Char(23) {"B"c, "C"c, "D"c, "F"c, "G"c, "H"c, "J"c, "K"c, "M"c, "P"c, "Q"c, "R"c, "T"c, "V"c, "W"c, "X"c, "Y"c, "2"c, "3"c, "4"c, "6"c, "7"c, "8"c, "9"c}
-      Dim decodedChars As Char() = New Char(29) {}
+      Dim decodedChars As Char() = New Char(28) {}
       Dim highBynary As New ArrayList()
       Dim j As Integer
       ' A missing product id makes the function return Nothing.
@@ -103,8 +103,7 @@ Public Class KeyDecoder
       Next
       ' Now iterate entire key (29 characters).
       For j = 28 To 0 Step -1
-         ' Positions 5, 11, 17 and 23 hold dashes, so 29 positions are filled and slot 29 stays
-         ' empty.
+         ' Positions 5, 11, 17 and 23 hold dashes, so all 29 positions are filled.
          If (j + 1) Mod 6 = 0 Then
             ' Add dashes in the key at proper location.
             decodedChars(j) = "-"c
@@ -193,7 +192,8 @@ Public Class KeyDecoder
    End Function
 
    ''' <summary>
-   ''' Office10Word has no Case here, so it yields an empty string.
+   ''' Returns an empty string when the subkey cannot be opened, including for enum members with no
+   ''' Case here.
    ''' </summary>
    Public Shared Function GetRegistryProductName(ByVal key As Key) As String
       Dim registryProductName As String
@@ -205,6 +205,8 @@ Public Class KeyDecoder
             Exit Select
          Case key.Office10
             rKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Office\10.0\Registration\{70630409-190D-4B06-A8AD-86DA9CE92D73}", False)
+            Exit Select
+         Case key.Office10Word
             rKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Office\10.0\Registration\{90280409-6000-11D3-8CFE-0050048383C9}", False)
             Exit Select
          Case key.OfficeInfoPath2003
