@@ -253,9 +253,8 @@ Public Class KeyDecoder
       Dim productkey() As Byte
       Dim strChrKey As String
       Dim intCounter As Integer = 0
-      Dim intLat As Integer
-      Dim intScoob As Short
-      Dim str As String
+      Dim intIndex As Integer
+      Dim intRemainder As Short
 
 
       ReDim Preserve byteDPI(14)
@@ -297,19 +296,19 @@ Public Class KeyDecoder
       ' remainder picks one character, producing 25 characters from last to first.
       For intCounter = 24 To 0 Step -1
 
-         intScoob = 0
-         For intLat = 14 To 0 Step -1
-            ' intScoob * 256 always has a zero low byte, so Xor with the byte acts as Or; the
+         intRemainder = 0
+         For intIndex = 14 To 0 Step -1
+            ' intRemainder * 256 always has a zero low byte, so Xor with the byte acts as Or; the
             ' largest value, 23 * 256 + 255 = 6143, still fits in a Short.
-            intScoob = (intScoob * 256 Xor byteDPI(intLat))
+            intRemainder = (intRemainder * 256 Xor byteDPI(intIndex))
             ' Int of the floating division floors the quotient, and 6143 / 24 floors to 255, so
             ' the result always fits back into a Byte.
-            byteDPI(intLat) = Int(intScoob / 24)
-            intScoob = (intScoob Mod 24)
-         Next intLat
+            byteDPI(intIndex) = Int(intRemainder / 24)
+            intRemainder = (intRemainder Mod 24)
+         Next intIndex
 
          ' strChrKey starts as Nothing, which VB concatenation treats as an empty string.
-         strChrKey = Chr(productkey(intScoob)) & strChrKey
+         strChrKey = Chr(productkey(intRemainder)) & strChrKey
 
          ' Prepending a dash after characters 20, 15, 10 and 5 gives five groups of five, 29
          ' characters in all; no dash goes before the first group.
@@ -318,9 +317,7 @@ Public Class KeyDecoder
          End If
       Next intCounter
 
-      str = strChrKey
-
-      Return (str)
+      Return strChrKey
    End Function
 
 End Class
