@@ -86,11 +86,11 @@ Public Class KeyDecoder
       Return digitalProductId
    End Function
 
-   Public Shared Function DecodeProductKey1(ByVal digitalProductId As Byte()) As [String]
+   Public Shared Function DecodeProductKey1(ByVal digitalProductId As Byte()) As String
       ' Only up to 24 characters are ever used - call it the key character map.
       Dim map As Char() = New Char(23) {"B"c, "C"c, "D"c, "F"c, "G"c, "H"c, "J"c, "K"c, "M"c, "P"c, "Q"c, "R"c, "T"c, "V"c, "W"c, "X"c, "Y"c, "2"c, "3"c, "4"c, "6"c, "7"c, "8"c, "9"c}
       Dim decodedChars As Char() = New Char(28) {}
-      Dim highBynary As New ArrayList()
+      Dim keyBytes As New ArrayList()
       Dim j As Integer
       ' A missing product id makes the function return Nothing.
       If IsNothing(digitalProductId) Then
@@ -99,7 +99,7 @@ Public Class KeyDecoder
       ' Bytes 52 to 67 are copied, so the array needs at least 68 bytes, though only the first 15
       ' copies are decoded.
       For i As Integer = 52 To 67
-         highBynary.Add(digitalProductId(i))
+         keyBytes.Add(digitalProductId(i))
       Next
       ' Now iterate entire key (29 characters).
       For j = 28 To 0 Step -1
@@ -116,11 +116,11 @@ Public Class KeyDecoder
                ' The carried remainder becomes the high byte of the next digit, as in long
                ' division; for example, remainder 5 and byte 16 give 1296, which yields 54 with
                ' remainder 0, or "B".
-               Dim highLowByte As Integer = ((remainder << 8) Or CByte(highBynary(i)))
+               Dim highLowByte As Integer = ((remainder << 8) Or CByte(keyBytes(i)))
 
                On Error Resume Next
                ' The quotient is at most (23 * 256 + 255) \ 24 = 255, so it fits in a Byte.
-               highBynary(i) = CByte(highLowByte \ 24)
+               keyBytes(i) = CByte(highLowByte \ 24)
                On Error GoTo 0
 
                remainder = highLowByte Mod 24
@@ -130,7 +130,7 @@ Public Class KeyDecoder
             Next i
          End If
       Next j
-      Return New [String](decodedChars)
+      Return New String(decodedChars)
    End Function
 
 
